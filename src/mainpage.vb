@@ -9,6 +9,7 @@ Public Class mainpage
     Dim lo5 As String
     Dim cut As class_cut_txt = New class_cut_txt
     Private Sub mainpage_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        RemoveHandler Me.FormClosing, AddressOf mainpage_FormClosing
         Application.Exit()
     End Sub
 

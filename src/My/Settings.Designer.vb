@@ -43,6 +43,15 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8080/")> _
+        Public ReadOnly Property WEB_PATH() As String
+            Get
+                Return CType(Me("WEB_PATH"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 
