@@ -75,16 +75,19 @@ Module Lab
     End Sub
 
     ''' <summary>
-    ''' Runs action; each modal window that it opens is closed with answer and described in the
-    ''' returned list: a message box by its text, an html_view by its e_url, another form by its type.
+    ''' Runs action; each modal window that it opens is described in the returned list (a message
+    ''' box by its text, an html_view by its e_url, another form by its type) and closed by close,
+    ''' or else answered with answer.
     ''' </summary>
-    Function Dialogs(ByVal action As Action, Optional ByVal answer As DialogResult = DialogResult.OK) As List(Of String)
+    Function Dialogs(ByVal action As Action, Optional ByVal close As Action(Of Form) = Nothing, Optional ByVal answer As DialogResult = DialogResult.OK) As List(Of String)
         Dim seen As New List(Of String)
+        Dim closed As New List(Of Form)
         Dim closer As New Windows.Forms.Timer With {.Interval = 100}
         AddHandler closer.Tick, Sub()
                                     For Each form As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
                                         seen.Add(Describe(form))
-                                        form.DialogResult = answer
+                                        closed.Add(form)
+                                        If close Is Nothing Then form.DialogResult = answer Else close(form)
                                     Next
                                 End Sub
         closer.Start()
@@ -92,6 +95,9 @@ Module Lab
             action()
         Finally
             closer.Dispose()
+            ' Disposed now rather than by the finalizer: a WebBrowser that Mono finalizes later stops
+            ' the WebBrowser of the next mainpage from navigating.
+            closed.ForEach(Sub(f) f.Dispose())
         End Try
         Return seen
     End Function

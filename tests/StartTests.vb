@@ -1,4 +1,5 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+<Assembly: TestCollectionOrderer("WindowsApplication1.Tests.CloseLast", "WindowsApplication1.Tests")>
 
 Public Class StartTests
     <Fact>
@@ -11,4 +12,22 @@ Public Class StartTests
             Assert.Equal({"15-Jul-56", "03-Jun-56", "08-May-56"}, page.ListView2.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
         End Using
     End Sub
+End Class
+
+''' <summary>Runs last: Application.Exit, which closing calls, leaves Mono's WebBrowser unable to start again.</summary>
+Public Class CloseTests
+    <Fact>
+    Public Sub Closing_the_main_window_ends_it()
+        Dim page As mainpage = LoadMainpage()
+        page.Close()
+        Assert.True(page.IsDisposed)
+    End Sub
+End Class
+
+Public Class CloseLast
+    Implements ITestCollectionOrderer
+
+    Public Function OrderTestCollections(ByVal collections As IEnumerable(Of Abstractions.ITestCollection)) As IEnumerable(Of Abstractions.ITestCollection) Implements ITestCollectionOrderer.OrderTestCollections
+        Return collections.OrderBy(Function(c) c.DisplayName.Contains(NameOf(CloseTests)))
+    End Function
 End Class
