@@ -103,7 +103,7 @@ Public Class mainpage
         myDocument.Load("C:\dravovel_pro\tmp_xml.xml")
         Dim patItemList As XmlNodeList = myDocument.SelectNodes("pat/item")
         For Each spList As XmlNode In patItemList
-            Dim tspno, tname, thosname, tstatus, trecieve, treport, tcharge, thn, tpathologist As String
+            Dim tspno, tname, thosname, tstatus, trecieve, treport, tcharge, thn As String, tpathologist As String = ""
             tspno = spList.SelectSingleNode("spno").InnerText
             tname = spList.SelectSingleNode("fname1").InnerText + " " + spList.SelectSingleNode("fname2").InnerText + "  " + spList.SelectSingleNode("fname3").InnerText
             thosname = spList.SelectSingleNode("hosname").InnerText
@@ -145,7 +145,7 @@ Public Class mainpage
         myDocument.Load("C:\dravovel_pro\tmp_xml.xml")
         Dim patItemList As XmlNodeList = myDocument.SelectNodes("pat/item")
         For Each spList As XmlNode In patItemList
-            Dim tspno, tname, thosname, tstatus, trecieve, treport, tcharge, thn, tpathologist As String
+            Dim tspno, tname, thosname, tstatus, trecieve, treport, tcharge, thn As String, tpathologist As String = ""
             tspno = spList.SelectSingleNode("spno").InnerText
             tname = spList.SelectSingleNode("fname1").InnerText + " " + spList.SelectSingleNode("fname2").InnerText + "  " + spList.SelectSingleNode("fname3").InnerText
             thosname = spList.SelectSingleNode("hosname").InnerText
@@ -183,7 +183,7 @@ Public Class mainpage
         Dim patItemList As XmlNodeList = myDocument.SelectNodes("pat/item")
 
         For Each spList As XmlNode In patItemList
-            Dim tspno, tname, thosname, tstatus, trecieve, treport, tcharge, thn, tpathologist As String
+            Dim tspno, tname, thosname, tstatus, trecieve, treport, tcharge, thn As String, tpathologist As String = ""
             tspno = spList.SelectSingleNode("spno").InnerText
             tname = spList.SelectSingleNode("fname1").InnerText + " " + spList.SelectSingleNode("fname2").InnerText + "  " + spList.SelectSingleNode("fname3").InnerText
             thosname = spList.SelectSingleNode("hosname").InnerText
@@ -311,7 +311,7 @@ Public Class mainpage
         Dim patItemList As XmlNodeList = myDocument.SelectNodes("pat/item")
 
         For Each spList As XmlNode In patItemList
-            Dim tspno, tname, thosname, tstatus, trecieve, treport, tcharge, thn, tpathologist As String
+            Dim tspno, tname, thosname, tstatus, trecieve, treport, tcharge, thn As String, tpathologist As String = ""
             tspno = spList.SelectSingleNode("spno").InnerText
             tname = spList.SelectSingleNode("fname1").InnerText + " " + spList.SelectSingleNode("fname2").InnerText + "  " + spList.SelectSingleNode("fname3").InnerText
             thosname = spList.SelectSingleNode("hosname").InnerText
@@ -350,7 +350,7 @@ Public Class mainpage
         Dim patItemList As XmlNodeList = myDocument.SelectNodes("pat/item")
 
         For Each spList As XmlNode In patItemList
-            Dim tspno, tname, thosname, tstatus, trecieve, treport, tcharge, thn, tpathologist As String
+            Dim tspno, tname, thosname, tstatus, trecieve, treport, tcharge, thn As String, tpathologist As String = ""
             tspno = spList.SelectSingleNode("spno").InnerText
             tname = spList.SelectSingleNode("fname1").InnerText + " " + spList.SelectSingleNode("fname2").InnerText + "  " + spList.SelectSingleNode("fname3").InnerText
             thosname = spList.SelectSingleNode("hosname").InnerText
@@ -390,7 +390,7 @@ Public Class mainpage
         Dim patItemList As XmlNodeList = myDocument.SelectNodes("pat/item")
 
         For Each spList As XmlNode In patItemList
-            Dim tspno, tname, thosname, tstatus, trecieve, treport, tcharge, thn, tpathologist As String
+            Dim tspno, tname, thosname, tstatus, trecieve, treport, tcharge, thn As String, tpathologist As String = ""
             tspno = spList.SelectSingleNode("spno").InnerText
             tname = spList.SelectSingleNode("fname1").InnerText + " " + spList.SelectSingleNode("fname2").InnerText + "  " + spList.SelectSingleNode("fname3").InnerText
             thosname = spList.SelectSingleNode("hosname").InnerText
@@ -764,7 +764,7 @@ Public Class mainpage
         Dim patItemList As XmlNodeList = myDocument.SelectNodes("pat/item")
 
         For Each spList As XmlNode In patItemList
-            Dim tspno, tname, thosname, tstatus, trecieve, treport, tcharge, thn, tpathologist As String
+            Dim tspno, tname, thosname, tstatus, trecieve, treport, tcharge, thn As String, tpathologist As String = ""
             tspno = spList.SelectSingleNode("spno").InnerText
             tname = spList.SelectSingleNode("fname1").InnerText + " " + spList.SelectSingleNode("fname2").InnerText + "  " + spList.SelectSingleNode("fname3").InnerText
             thosname = spList.SelectSingleNode("hosname").InnerText

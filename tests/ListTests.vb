@@ -55,13 +55,14 @@ Public Class ListTests
     End Sub
 
     <Fact>
-    Public Sub Statuses_are_shown_as_words_and_report_rows_are_green()
+    Public Sub Statuses_are_shown_as_words_and_only_report_rows_are_green_with_a_pathologist()
         Using page As mainpage = LoadMainpage()
             page.Button17.PerformClick()
             Dim shown = page.ListView1.Items.Cast(Of ListViewItem)().ToDictionary(Function(i) i.Text)
             Assert.Equal({"View Report", "0%", "50%", "75%"}, {"S56-0001", "S56-0005", "S56-0006", "S56-0004"}.Select(Function(s) shown(s).SubItems(3).Text))
             Assert.Equal({Color.Green, Color.White}, {shown("FN56-0002").SubItems(6).BackColor, shown("FN56-0002").SubItems(0).ForeColor})
             Assert.Equal({Color.White, Color.Black}, {shown("S56-0004").SubItems(6).BackColor, shown("S56-0004").SubItems(0).ForeColor})
+            Assert.Equal("", shown("S56-0004").SubItems(8).Text)
         End Using
     End Sub
 
