@@ -11,7 +11,7 @@ done
 work="$top/run"
 mkdir -p "$work/C:/dravovel_pro" "$work/C:/e-dravovel_printfile"
 cp "$top"/src/templates/*.doc "$work/C:/dravovel_pro/"
-export MONO_IOMAP=all LANG=en_GB.UTF-8 PATH="$top/stubs/explorer/bin/Debug/net48:$PATH"
+export MONO_IOMAP=all LANG=en_GB.UTF-8 PATH="$top/stubs/explorer:$PATH"
 trap 'kill $(jobs -p) 2>/dev/null' EXIT
 if [ -z "$DISPLAY" ]; then
   Xvfb :99 -screen 0 1280x1024x24 >/dev/null 2>&1 &

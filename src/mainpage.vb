@@ -626,7 +626,7 @@ Public Class mainpage
     Public Function find_result_online(ByVal sp_code As String, ByVal table_name As String) As String
         Dim readweb As New read_web_html
         Dim str_result As String
-        str_result = readweb.readweb(WEB_PATH + "syrinor_system/webservice/web_ser_result_spno.php?spno=" + sp_code + "&tablename=" + sp_code.Substring(0, 3))
+        str_result = readweb.readweb(WEB_PATH + "syrinor_system/webservice/web_ser_result_spno.php?spno=" + sp_code + "&tablename=" + table_name)
         find_result_online = str_result
     End Function
 
@@ -676,7 +676,7 @@ Public Class mainpage
     End Sub
     Public Function find_file_in_floder(ByVal spno As String) As Boolean
         Dim str_path As String
-        str_path = "C:\e-dravovel_printfile\" + spno + ".doc"
+        str_path = "C:/e-dravovel_printfile/" + spno + ".doc"
         Dim xfile As New System.IO.FileInfo(str_path)
         If xfile.Exists Then
             find_file_in_floder = True
@@ -686,7 +686,7 @@ Public Class mainpage
     End Function
     Public Function del_file(ByVal spno As String)
         Dim str_path As String
-        str_path = "C:\e-dravovel_printfile\" + spno + ".doc"
+        str_path = "C:/e-dravovel_printfile/" + spno + ".doc"
         Dim xfile As New System.IO.FileInfo(str_path)
         xfile.Delete()
     End Function
