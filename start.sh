@@ -19,5 +19,7 @@ if [ -z "$DISPLAY" ]; then
   sleep 1
 fi
 mono "$top/stubs/webservice/bin/Debug/net48/webservice.exe" 8080 >/dev/null &
+# The program asks the service for the user's details as it loads, so the service must answer first.
+for try in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/8080) 2>/dev/null && break; sleep 0.1; done
 cd "$work"
 mono "$top/src/bin/Debug/net48/WindowsApplication1.exe" "$@"
