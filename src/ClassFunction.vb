@@ -88,8 +88,9 @@ Public Class ClassFunction
         dateHB = CDate(born)
         Try
             Dim ageMonth As Integer
-            ' DateDiff counts month boundaries crossed, not whole months: 31 Jan to 1 Feb is 1.
+            ' DateDiff counts month boundaries crossed, so a month not yet whole is taken back.
             ageMonth = DateDiff(DateInterval.Month, dateHB, Date.Today)
+            If dateHB.AddMonths(ageMonth) > Date.Today Then ageMonth -= 1
             Select Case ageMonth
                 Case Is < lessthanMonth
                     IsAgeLessThan = True
@@ -106,6 +107,7 @@ Public Class ClassFunction
             rdate = CDate(bdate)
             Try
                 month = DateDiff(DateInterval.Month, rdate, Date.Today)
+                If rdate.AddMonths(month) > Date.Today Then month -= 1
                 ' Gives the age in years from whole months, so 18 months gives "1.500".
                 tage = Format(month / 12, "0.000")
             Catch ex As Exception
@@ -169,10 +171,10 @@ Public Class ClassFunction
     End Function
 
     Function find_text_and_keep_later(ByVal txtCut As String, ByVal txtFind As String, ByVal legth_find As Integer)
-        ' InStr is 1-based and returns 0 when txtFind is absent, which Mid rejects. The cut starts
+        ' InStr is 1-based and returns 0 when txtFind is absent, which gives "". The cut starts
         ' at the match, so "AB-123", "-", 4 gives "-123".
         intfind_point = InStr(txtCut, txtFind)
-        e_txtSubstring = Mid(txtCut, intfind_point, legth_find)
+        e_txtSubstring = If(intfind_point = 0, "", Mid(txtCut, intfind_point, legth_find))
     End Function
     ''' <summary>
     ''' Returns {years, months, days}, or {-1, -1, -1} when DateBirth is after DateCalc.

@@ -75,9 +75,9 @@ Public Class class_cut_txt
         Dim sr As System.IO.StreamReader = New System.IO.StreamReader(fileread, System.Text.Encoding.Default)
         Dim stp As Boolean
         stp = False
+        keeptxt = ""
         While (sr.Peek() <> -1)
-            ' keeptxt is never cleared, so each call appends to text read by earlier calls on this
-            ' instance. ReadLine drops line breaks, so lines are joined directly.
+            ' ReadLine drops line breaks, so lines are joined directly.
             keeptxt = keeptxt & sr.ReadLine()
         End While
         finaltxt = searchData_after(keeptxt, txtStartkeep)
@@ -90,14 +90,16 @@ Public Class class_cut_txt
         Dim sRead As StreamReader
         req = WebRequest.Create(url)
         res = req.GetResponse()
-        ' Encoding.Default is the system ANSI code page, unlike viewSource, which decodes as
-        ' UTF-8.
-        sRead = New StreamReader(res.GetResponseStream, System.Text.Encoding.Default)
+        ' Decoded as UTF-8, as viewSource does.
+        sRead = New StreamReader(res.GetResponseStream, System.Text.Encoding.UTF8)
         Dim stp As Boolean
         stp = False
+        keeptxt = ""
         While (sRead.Peek() <> -1)
             keeptxt = keeptxt & sRead.ReadLine()
         End While
+        sRead.Close()
+        res.Close()
         finaltxt = searchData_after(keeptxt, txtStartkeep)
         StartKeepText_url = finaltxt
     End Function
@@ -124,9 +126,12 @@ Public Class class_cut_txt
             sRead = New StreamReader(res.GetResponseStream, System.Text.Encoding.UTF8)
             Dim stp As Boolean
             stp = False
+            keeptxt = ""
             While (sRead.Peek() <> -1)
                 keeptxt = keeptxt & sRead.ReadLine()
             End While
+            sRead.Close()
+            res.Close()
             finaltxt = keeptxt
             viewSource = finaltxt
         Catch ex As Exception
@@ -204,18 +209,18 @@ Public Class class_cut_txt
         Dim count_word As Integer
         Dim find_string As String
         Dim alldata_clone As String
-        ' loopsheet starts at 1 and is raised before the first exit test, so the result is never
-        ' below 2. Three <item> blocks with wording "<item>" give 3. The loop caps the result at
-        ' 1002.
-        loopsheet = 1
-        alldata_clone = searchData_after(alldata, wording)
+        ' Each pass counts one "<item>" and drops text through the next wording, so three <item>
+        ' blocks with wording "<item>" give 3, one gives 1 and none 0. The loop caps the result at
+        ' 1001.
+        loopsheet = 0
+        alldata_clone = alldata
         For count_word = 0 To 1000
-            alldata_clone = searchData_after(alldata_clone, wording)
             find_string = alldata_clone.IndexOf("<item>")
-            loopsheet += 1
             If find_string = -1 Then
                 Exit For
             End If
+            alldata_clone = searchData_after(alldata_clone, wording)
+            loopsheet += 1
         Next
         findword_andcount = loopsheet
     End Function

@@ -33,7 +33,10 @@ Public Class class_spno
        xmlrec = xdoc.SelectNodes("pat/item")
        ' Every item must have all these children, or SelectSingleNode returns Nothing and
        ' InnerText throws. With several items the fields keep the last one's values. With none
-       ' they keep earlier values.
+       ' they are Nothing, not an earlier specimen's values.
+       e_spno = Nothing : e_pname = Nothing : e_hosname = Nothing : e_dstatus = Nothing
+       e_sp_recievedate = Nothing : e_prove_time = Nothing : e_sp_charge = Nothing : e_sp_hn = Nothing
+       e_sp_pathologist = Nothing : e_physician = Nothing : e_sp_sex = Nothing : e_age = Nothing
        For Each xNode In xmlrec
            e_spno = xNode.SelectSingleNode("spno").InnerText
            e_pname = xNode.SelectSingleNode("fname1").InnerText & " " & xNode.SelectSingleNode("fname2").InnerText & "  " & xNode.SelectSingleNode("fname3").InnerText

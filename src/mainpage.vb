@@ -97,7 +97,7 @@ Public Class mainpage
     Public Function show_search_spno1() As Boolean
         ListView1.Items.Clear()
         Dim create_xml = New create_xml_file
-        create_xml.create_file(WEB_PATH + "syrinor_system/webservice/web_ser_spdata_spname_spsurname.php?lo1=" + lo1 + "&lo2=" + lo2 + "&lo3=" + lo3 + "&lo4=" + lo4 + "&lo5=" + lo5 + "&sp_patname=" + txtName.Text + "&sp_patsurname=" + txSurname.Text)
+        create_xml.create_file(WEB_PATH + "syrinor_system/webservice/web_ser_spdata_spname_spsurname.php?lo1=" + lo1 + "&lo2=" + lo2 + "&lo3=" + lo3 + "&lo4=" + lo4 + "&lo5=" + lo5 + "&sp_patname=" + Uri.EscapeDataString(txtName.Text) + "&sp_patsurname=" + Uri.EscapeDataString(txSurname.Text))
         Dim myDocument As New XmlDocument()
         myDocument.XmlResolver = Nothing
         myDocument.Load("C:\dravovel_pro\tmp_xml.xml")
@@ -343,7 +343,7 @@ Public Class mainpage
     Private Sub Button6_Click(sender As System.Object, e As System.EventArgs) Handles Button6.Click
         ListView1.Items.Clear()
         Dim create_xml = New create_xml_file
-        create_xml.create_file(WEB_PATH + "syrinor_system/webservice/web_ser_spdata_spno.php?lo1=" + lo1 + "&lo2=" + lo2 + "&lo3=" + lo3 + "&lo4=" + lo4 + "&lo5=" + lo5 + "&spno=" + TextBox2.Text)
+        create_xml.create_file(WEB_PATH + "syrinor_system/webservice/web_ser_spdata_spno.php?lo1=" + lo1 + "&lo2=" + lo2 + "&lo3=" + lo3 + "&lo4=" + lo4 + "&lo5=" + lo5 + "&spno=" + Uri.EscapeDataString(TextBox2.Text))
         Dim myDocument As New XmlDocument()
         myDocument.XmlResolver = Nothing
         myDocument.Load("C:\dravovel_pro\tmp_xml.xml")
@@ -383,7 +383,7 @@ Public Class mainpage
     Private Sub Button18_Click(sender As System.Object, e As System.EventArgs) Handles Button18.Click
         ListView1.Items.Clear()
         Dim create_xml = New create_xml_file
-        create_xml.create_file(WEB_PATH + "syrinor_system/webservice/web_ser_spdata_hn.php?lo1=" + lo1 + "&lo2=" + lo2 + "&lo3=" + lo3 + "&lo4=" + lo4 + "&lo5=" + lo5 + "&hn=" + txtHN.Text)
+        create_xml.create_file(WEB_PATH + "syrinor_system/webservice/web_ser_spdata_hn.php?lo1=" + lo1 + "&lo2=" + lo2 + "&lo3=" + lo3 + "&lo4=" + lo4 + "&lo5=" + lo5 + "&hn=" + Uri.EscapeDataString(txtHN.Text))
         Dim myDocument As New XmlDocument()
         myDocument.XmlResolver = Nothing
         myDocument.Load("C:\dravovel_pro\tmp_xml.xml")
@@ -647,7 +647,11 @@ Public Class mainpage
                             Create_Word_data_online(ListView1.Items(i).SubItems(0).Text, ListView1.Items(i).SubItems(1).Text, ListView1.Items(i).SubItems(6).Text, ListView1.Items(i).SubItems(8).Text)
                             chk = CheckBox1.Checked
                             If chk = True Then
-                                Process.Start("C:\e-dravovel_printfile\" + ListView1.Items(i).SubItems(0).Text + ".doc")
+                                Try
+                                    Process.Start("C:\e-dravovel_printfile\" + ListView1.Items(i).SubItems(0).Text + ".doc")
+                                Catch ex As Exception
+
+                                End Try
                             End If
 
                         End If
@@ -755,8 +759,8 @@ Public Class mainpage
 
     Public Function search_diag_result(ByVal table_search As String, ByVal date1 As String, ByVal date2 As String)
         Dim create_xml = New create_xml_file
-        create_xml.create_file(WEB_PATH + "syrinor_system/webservice/web_ser_result_search.php?lo1=" + lo1 + "&lo2=" + lo2 + "&lo3=" + lo3 + "&lo4=" + lo4 + "&lo5=" + lo5 + "&search_txt=" + TextBox1.Text + "&result_table=" + table_search + "&date1=" + date1 + "&date2=" + date2)
-        TextBox5.Text = WEB_PATH + "syrinor_system/webservice/web_ser_result_search.php?lo1=" + lo1 + "&lo2=" + lo2 + "&lo3=" + lo3 + "&lo4=" + lo4 + "&lo5=" + lo5 + "&search_txt=" + TextBox1.Text + "&result_table=" + table_search + "&date1=" + date1 + "&date2=" + date2
+        create_xml.create_file(WEB_PATH + "syrinor_system/webservice/web_ser_result_search.php?lo1=" + lo1 + "&lo2=" + lo2 + "&lo3=" + lo3 + "&lo4=" + lo4 + "&lo5=" + lo5 + "&search_txt=" + Uri.EscapeDataString(TextBox1.Text) + "&result_table=" + table_search + "&date1=" + date1 + "&date2=" + date2)
+        TextBox5.Text = WEB_PATH + "syrinor_system/webservice/web_ser_result_search.php?lo1=" + lo1 + "&lo2=" + lo2 + "&lo3=" + lo3 + "&lo4=" + lo4 + "&lo5=" + lo5 + "&search_txt=" + Uri.EscapeDataString(TextBox1.Text) + "&result_table=" + table_search + "&date1=" + date1 + "&date2=" + date2
 
         Dim myDocument As New XmlDocument()
         myDocument.XmlResolver = Nothing
@@ -867,7 +871,11 @@ Public Class mainpage
                             Create_Word_data_online(ListView4.Items(i).SubItems(0).Text, ListView4.Items(i).SubItems(1).Text, ListView4.Items(i).SubItems(6).Text, ListView4.Items(i).SubItems(8).Text)
                             chk = CheckBox1.Checked
                             If chk = True Then
-                                Process.Start("C:\e-dravovel_printfile\" + ListView4.Items(i).SubItems(0).Text + ".doc")
+                                Try
+                                    Process.Start("C:\e-dravovel_printfile\" + ListView4.Items(i).SubItems(0).Text + ".doc")
+                                Catch ex As Exception
+
+                                End Try
                             End If
 
                         End If

@@ -9,7 +9,7 @@ Public Class read_web_html
     ''' callers must check the result's type.
     ''' </summary>
     Public Function readweb(ByVal url As String)
-        Dim encode As String
+        Dim encode As String = "utf"
         Dim reader As StreamReader
         Dim response As WebResponse
         Dim request As WebRequest = WebRequest.Create(url)
@@ -31,6 +31,9 @@ Public Class read_web_html
             Return (str_respone)
         Catch ex As Exception
         Return (0)
+        Finally
+            If reader IsNot Nothing Then reader.Close()
+            If response IsNot Nothing Then response.Close()
     End Try
 End Function
 End Class

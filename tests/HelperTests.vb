@@ -77,7 +77,8 @@ Public Class TextHelperTests
         Assert.Equal("H", f.e_outputtext)
         f.find_text_and_keep_later("AB-123", "-", 4)
         Assert.Equal({"-123", "3"}, {f.e_txtSubstring, CStr(f.intfind_point)})
-        Assert.Throws(Of ArgumentException)(Sub() f.find_text_and_keep_later("AB123", "-", 4))
+        f.find_text_and_keep_later("AB123", "-", 4)
+        Assert.Equal("", f.e_txtSubstring)
     End Sub
 
     <Fact>
@@ -100,8 +101,9 @@ Public Class TextHelperTests
         Assert.Equal(3, cut.countword("  a bb" & vbTab & "c "))
         Dim items As String = "<item>a</item><item>b</item><item>c</item>"
         Assert.Equal(3, cut.findword_andcount("<item>", items))
-        Assert.Equal(2, cut.findword_andcount("<item>", "<item>a</item>"))
+        Assert.Equal({1, 0}, {cut.findword_andcount("<item>", "<item>a</item>"), cut.findword_andcount("<item>", "<pat></pat>")})
         Assert.Equal({"a", "b", "c", Nothing}, cut.read_dynamic_xml("<item>", items))
+        Assert.Equal({"a", Nothing}, cut.read_dynamic_xml("<item>", "<item>a</item>"))
     End Sub
 
     <Fact>
@@ -121,7 +123,8 @@ Public Class ReadingTests
         File.WriteAllText("lines.txt", "head" & vbLf & "START:abc" & vbLf & "xyz" & vbLf)
         Dim cut As New class_cut_txt
         Assert.Equal("abcxyz", cut.StartKeepText_file("lines.txt", "START:"))
-        Assert.Equal("abcxyzheadSTART:abcxyz", cut.StartKeepText_file("lines.txt", "START:"))
+        File.WriteAllText("lines2.txt", "START:second" & vbLf)
+        Assert.Equal("second", cut.StartKeepText_file("lines2.txt", "START:"))
         Assert.Equal("headSTART:abcxyz", cut.cutLine("lines.txt"))
         Assert.Null(cut.cutLine("no such file.txt"))
     End Sub
@@ -129,8 +132,13 @@ Public Class ReadingTests
     <Fact>
     Public Sub Reading_a_page_of_the_web_service()
         Start()
-        Assert.StartsWith("Test Hospital</hosname>", CStr(New class_cut_txt().StartKeepText_url(WEB_PATH & page, "<hosname>")))
-        Assert.Contains("</location>  <location>L2</location>", CStr(New class_cut_txt().viewSource(WEB_PATH & page)))
+        Dim cut As New class_cut_txt
+        Dim after As String = CStr(cut.StartKeepText_url(WEB_PATH & page, "<hosname>"))
+        Assert.StartsWith("Test Hospital</hosname>", after)
+        Assert.Equal(after, cut.StartKeepText_url(WEB_PATH & page, "<hosname>"))
+        Dim source As String = CStr(cut.viewSource(WEB_PATH & page))
+        Assert.Contains("</location>  <location>L2</location>", source)
+        Assert.Equal(source, cut.viewSource(WEB_PATH & page))
         Dim text As Object = New read_web_html().readweb(WEB_PATH & page)
         Assert.Contains("<hosname>Khon Kaen</hosname>" & vbLf, CStr(text))
         Assert.Equal(0, New read_web_html().readweb(WEB_PATH & "ad/index.php"))

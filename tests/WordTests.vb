@@ -50,8 +50,19 @@ Public Class WordTests
             SelectRow(page.ListView1, "CY56-0003")
             Assert.Single(Dialogs(AddressOf page.สรางFileMSWordToolStripMenuItem.PerformClick, answer:=DialogResult.No))
             Assert.Equal("old", Written("CY56-0003"))
+            page.CheckBox1.Checked = True
             Assert.Single(Dialogs(AddressOf page.สรางFileMSWordToolStripMenuItem.PerformClick, answer:=DialogResult.Yes))
             Assert.Contains("Pathologist: NipaDara", Written("CY56-0003"))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub A_specimen_number_that_is_not_found_keeps_no_earlier_patients_details()
+        Start()
+        Dim detail As New class_spno
+        detail.find_spno_detail("S56-0001")
+        Assert.Equal("Mr. Somchai  Jaidee", detail.e_pname)
+        detail.find_spno_detail("S56-9999")
+        Assert.Equal({Nothing, Nothing, Nothing}, {detail.e_spno, detail.e_pname, detail.e_sp_hn})
     End Sub
 End Class
