@@ -167,7 +167,7 @@ Public Class ClassFunction
         Dim Ayear As String
         Ayear = Format((Val(DatePart(DateInterval.Year, date1)) - 543), "0000")
         ' Keeps the last two digits of the Gregorian year, so Buddhist year 2566 gives "23".
-        serial_year = Mid(Ayear, 2 + 1, 2)
+        serial_year = Mid(Ayear, 3, 2)
     End Function
 
     Function find_text_and_keep_later(ByVal txtCut As String, ByVal txtFind As String, ByVal legth_find As Integer)
