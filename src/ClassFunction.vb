@@ -15,7 +15,6 @@ Public Class ClassFunction
         Dim mdate, tmonth, tyear As Integer
         Dim sdate As String
         Dim smonth As String
-        Dim syear As String
         Try
             tyear = Format((Val(DatePart(DateInterval.Year, date1)) - 543), "0000")
             tmonth = Format(DatePart(DateInterval.Month, date1), "00")
@@ -33,7 +32,6 @@ Public Class ClassFunction
             Else
                 sdate = mdate
             End If
-            syear = tyear
             tdate = tyear & "-" & smonth & "-" & sdate
         Catch ex As Exception
             tdate = ""
@@ -43,11 +41,7 @@ Public Class ClassFunction
     End Function
 
     Function select_date(ByVal date1 As Date)
-        Dim mdate, tmonth, tyear As Integer
-        Dim sdate As String
-        Dim smonth As String
-        Dim syear As String
-        tyear = Format((Val(DatePart(DateInterval.Year, date1)) - 543), "0000")
+        Dim mdate, tmonth As Integer
         tmonth = DatePart(DateInterval.Month, date1)
         mdate = Format(DatePart(DateInterval.Day, date1), "00")
         ' mdate is an Integer, so r_day has no leading zero ("7", not "07").

@@ -41,13 +41,11 @@ Public Class class_cut_txt
    ''' Works like cut_between_after but keeps both markers: "a[b]c" gives "[b]".
    ''' </summary>
    Function cut_between_con(ByVal alltxt As String, Str1 As String, str2 As String)
-        Dim leng1, leng2, strP1, stopP2, endP1 As Double
+        Dim leng1, leng2, strP1, stopP2 As Double
         leng1 = Str1.Length
         leng2 = str2.Length
         strP1 = alltxt.IndexOf(Str1)
         stopP2 = alltxt.IndexOf(str2)
-
-        endP1 = strP1 + leng1
 
         cut_between_con = alltxt.Substring(strP1, stopP2 + leng2 - strP1)
 
@@ -73,8 +71,6 @@ Public Class class_cut_txt
 
     Function StartKeepText_file(ByVal fileread As String, ByVal txtStartkeep As String)
         Dim sr As System.IO.StreamReader = New System.IO.StreamReader(fileread, System.Text.Encoding.Default)
-        Dim stp As Boolean
-        stp = False
         keeptxt = ""
         While (sr.Peek() <> -1)
             ' ReadLine drops line breaks, so lines are joined directly.
@@ -92,8 +88,6 @@ Public Class class_cut_txt
         res = req.GetResponse()
         ' Decoded as UTF-8, as viewSource does.
         sRead = New StreamReader(res.GetResponseStream, System.Text.Encoding.UTF8)
-        Dim stp As Boolean
-        stp = False
         keeptxt = ""
         While (sRead.Peek() <> -1)
             keeptxt = keeptxt & sRead.ReadLine()
@@ -124,8 +118,6 @@ Public Class class_cut_txt
             req = WebRequest.Create(url)
             res = req.GetResponse
             sRead = New StreamReader(res.GetResponseStream, System.Text.Encoding.UTF8)
-            Dim stp As Boolean
-            stp = False
             keeptxt = ""
             While (sRead.Peek() <> -1)
                 keeptxt = keeptxt & sRead.ReadLine()
@@ -166,13 +158,11 @@ Public Class class_cut_txt
 
     End Function
     Function cutLine(ByVal filename As String)
-        Dim line As Integer
         Try
             ' Open the file to read from.
             Dim sr As StreamReader = New StreamReader(filename)
             Dim s As String
             Dim lineText As String
-            line = 1
             Do
                 lineText = sr.ReadLine()
                 ' ReadLine returns Nothing at end of file, and appending Nothing adds nothing, so

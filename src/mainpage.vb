@@ -215,10 +215,6 @@ Public Class mainpage
         Dim create_xml = New create_xml_file
         create_xml.create_file(WEB_PATH + "syrinor_system/webservice/web_ser_spdata_recievedate_group.php?lo1=" + lo1 + "&lo2=" + lo2 + "&lo3=" + lo3 + "&lo4=" + lo4 + "&lo5=" + lo5)
         Dim rs_name As XmlReader = XmlReader.Create("C:\dravovel_pro\tmp_xml.xml")
-        Dim cinl As Integer
-        Dim chk_hos As Integer
-        cinl = 0
-        chk_hos = 0
         Do While (rs_name.Read())
             If rs_name.IsStartElement Then
                 If rs_name.Name = "recievedate" Then
