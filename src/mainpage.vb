@@ -24,9 +24,9 @@ Public Class mainpage
     End Sub
 
     Public Function findlocation(ByVal username As String)
-        Dim hos_name, hos_tel, hot_add1, hot_add2, hot_pref As String
-        Dim cretae_xml = New create_xml_file
-        cretae_xml.create_file(WEB_PATH + "syrinor_system/webservice/web_ser_find_location.php?username=" + username)
+        Dim hos_name, hos_tel, hos_add1, hos_add2, hos_pref As String
+        Dim create_xml = New create_xml_file
+        create_xml.create_file(WEB_PATH + "syrinor_system/webservice/web_ser_find_location.php?username=" + username)
         Dim rs_name As XmlReader = XmlReader.Create("C:\dravovel_pro\tmp_xml.xml")
         Dim cinl As Integer
         Dim chk_hos As Integer
@@ -66,13 +66,13 @@ Public Class mainpage
                                 hos_tel = rs_name.Value.Trim
                             Case 2
 
-                                hot_add1 = rs_name.Value.Trim
+                                hos_add1 = rs_name.Value.Trim
                             Case 3
 
-                                hot_add2 = rs_name.Value.Trim
+                                hos_add2 = rs_name.Value.Trim
                             Case 4
 
-                                hot_pref = rs_name.Value.Trim
+                                hos_pref = rs_name.Value.Trim
                         End Select
                         chk_hos += 1
                     End If
@@ -84,9 +84,9 @@ Public Class mainpage
         rs_name.Close()
         ListView3.Items(3).SubItems(2).Text = hos_name
         ListView3.Items(3).SubItems(3).Text = hos_tel
-        ListView3.Items(3).SubItems(4).Text = hot_add1
-        ListView3.Items(3).SubItems(5).Text = hot_add2
-        ListView3.Items(3).SubItems(6).Text = hot_pref
+        ListView3.Items(3).SubItems(4).Text = hos_add1
+        ListView3.Items(3).SubItems(5).Text = hos_add2
+        ListView3.Items(3).SubItems(6).Text = hos_pref
     End Function
 
     Private Sub Button17_Click(sender As System.Object, e As System.EventArgs) Handles Button17.Click
