@@ -574,9 +574,9 @@ Public Class mainpage
         Me.Refresh()
     End Function
 
-    Public Function Create_Word_data_online(ByVal sp_code As String, ByVal fullname As String, ByVal chage As String, ByVal pathologist As String)
+    Public Function Create_Word_data_online(ByVal sp_code As String, ByVal fullname As String, ByVal charge As String, ByVal pathologist As String)
 
-        Dim log_name, sex, age, spno, hn, hos_name, dx, macro, micro, spno_type, recieve_date, prove_time, physician, spno_type_real, frasname As String
+        Dim sex, age, hn, hos_name, dx, macro, micro, spno_type, recieve_date, prove_time, physician As String
         spno_type = sp_code.Substring(0, 1).ToUpper
         Dim tname, table_name As String
         Select Case spno_type
@@ -594,7 +594,6 @@ Public Class mainpage
         Dim get_p1 As New class_cut_txt
         Dim result As String
         result = find_result_online(sp_code, table_name)
-        log_name = fullname
         'find result
         'find macro , micro
         result = get_p1.findDataBetween("<macro>", "</macro>", result)
@@ -605,9 +604,6 @@ Public Class mainpage
         macro = get_p1.stripHTML(macro)
         micro = get_p1.stripHTML(micro)
 
-        frasname = chage
-        spno_type_real = tname
-        physician = pathologist
         Dim spno_data As New class_spno
         spno_data.find_spno_detail(sp_code)
         sex = spno_data.e_sp_sex
@@ -617,13 +613,11 @@ Public Class mainpage
         recieve_date = spno_data.e_sp_recievedate
         prove_time = spno_data.e_prove_time
         physician = spno_data.e_physician
-        func_genword(log_name, sex, age, hos_name, hn, sp_code, recieve_date, prove_time, physician, pathologist, spno_type_real, frasname, dx, macro, micro)
+        func_genword(fullname, sex, age, hos_name, hn, sp_code, recieve_date, prove_time, physician, pathologist, tname, charge, dx, macro, micro)
     End Function
     Public Function find_result_online(ByVal sp_code As String, ByVal table_name As String) As String
         Dim readweb As New read_web_html
-        Dim str_result As String
-        str_result = readweb.readweb(WEB_PATH + "syrinor_system/webservice/web_ser_result_spno.php?spno=" + sp_code + "&tablename=" + table_name)
-        find_result_online = str_result
+        find_result_online = readweb.readweb(WEB_PATH + "syrinor_system/webservice/web_ser_result_spno.php?spno=" + sp_code + "&tablename=" + table_name)
     End Function
 
     Private Sub สรางFileMSWordToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles สรางFileMSWordToolStripMenuItem.Click

@@ -27,8 +27,7 @@ Public Class read_web_html
                 ' Any unmatched encode value falls back to the system default code page.
                 reader = New StreamReader(response.GetResponseStream, System.Text.Encoding.Default)
             End If
-            Dim str_respone = reader.ReadToEnd()
-            Return (str_respone)
+            Return reader.ReadToEnd()
         Catch ex As Exception
         Return (0)
         Finally
