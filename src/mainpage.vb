@@ -514,61 +514,61 @@ Public Class mainpage
 
         End If
 
-        Dim newobj As New Word.Application
-        newobj.Documents.Open(dotfile)
+        Dim word_app As New Word.Application
+        word_app.Documents.Open(dotfile)
 
-        newobj.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="name")
-        newobj.Selection.TypeText(patname)
+        word_app.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="name")
+        word_app.Selection.TypeText(patname)
 
-        newobj.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="sex")
-        newobj.Selection.TypeText(sex)
+        word_app.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="sex")
+        word_app.Selection.TypeText(sex)
 
-        newobj.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="age")
-        newobj.Selection.TypeText(age)
+        word_app.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="age")
+        word_app.Selection.TypeText(age)
 
-        newobj.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="hosclinic")
-        newobj.Selection.TypeText(hospital)
+        word_app.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="hosclinic")
+        word_app.Selection.TypeText(hospital)
 
-        newobj.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="physician")
-        newobj.Selection.TypeText(physician)
+        word_app.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="physician")
+        word_app.Selection.TypeText(physician)
 
-        newobj.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="spno")
-        newobj.Selection.TypeText(spno)
+        word_app.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="spno")
+        word_app.Selection.TypeText(spno)
 
-        newobj.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="sptype")
-        newobj.Selection.TypeText(sp_type)
+        word_app.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="sptype")
+        word_app.Selection.TypeText(sp_type)
 
-        newobj.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="doctor")
-        newobj.Selection.TypeText(pathologist)
+        word_app.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="doctor")
+        word_app.Selection.TypeText(pathologist)
 
-        newobj.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="recievedate")
-        newobj.Selection.TypeText(recieve_date)
+        word_app.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="recievedate")
+        word_app.Selection.TypeText(recieve_date)
 
-        newobj.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="reportdate")
-        newobj.Selection.TypeText(rdate_str)
+        word_app.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="reportdate")
+        word_app.Selection.TypeText(rdate_str)
 
-        newobj.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="hosno")
-        newobj.Selection.TypeText(hn)
+        word_app.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="hosno")
+        word_app.Selection.TypeText(hn)
 
-        newobj.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="charge")
-        newobj.Selection.TypeText(charge)
+        word_app.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="charge")
+        word_app.Selection.TypeText(charge)
 
-        newobj.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="diag")
-        newobj.Selection.TypeText(diag)
+        word_app.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="diag")
+        word_app.Selection.TypeText(diag)
 
-        newobj.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="macro")
-        newobj.Selection.TypeText(macro)
+        word_app.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="macro")
+        word_app.Selection.TypeText(macro)
 
-        newobj.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="micro")
-        newobj.Selection.TypeText(micro)
+        word_app.Selection.GoTo(What:=Word.WdGoToItem.wdGoToBookmark, Name:="micro")
+        word_app.Selection.TypeText(micro)
 
-        newobj.Visible = True
+        word_app.Visible = True
 
-        newobj.ActiveDocument.SaveAs(FileName:="C:\e-dravovel_printfile\" + spno + ".doc")
+        word_app.ActiveDocument.SaveAs(FileName:="C:\e-dravovel_printfile\" + spno + ".doc")
 
 
-        newobj.Documents.Close()
-        newobj.Quit()
+        word_app.Documents.Close()
+        word_app.Quit()
         Me.Enabled = True
         Me.Text = "Generate MS-Word File Finish"
         Me.Refresh()
@@ -591,18 +591,18 @@ Public Class mainpage
                 table_name = sp_code.Substring(0, 4)
         End Select
 
-        Dim get_p1 As New class_cut_txt
+        Dim cut As New class_cut_txt
         Dim result As String
         result = find_result_online(sp_code, table_name)
         'find result
         'find macro , micro
-        result = get_p1.findDataBetween("<macro>", "</macro>", result)
-        dx = get_p1.findDataBetween("Pathological Diagnosis:", "Macroscopic examination:", result)
-        macro = get_p1.findDataBetween("Macroscopic examination:", "Microscopic examination:", result)
-        micro = get_p1.searchData_after(result, "Microscopic examination:")
-        dx = get_p1.stripHTML(dx)
-        macro = get_p1.stripHTML(macro)
-        micro = get_p1.stripHTML(micro)
+        result = cut.findDataBetween("<macro>", "</macro>", result)
+        dx = cut.findDataBetween("Pathological Diagnosis:", "Macroscopic examination:", result)
+        macro = cut.findDataBetween("Macroscopic examination:", "Microscopic examination:", result)
+        micro = cut.searchData_after(result, "Microscopic examination:")
+        dx = cut.stripHTML(dx)
+        macro = cut.stripHTML(macro)
+        micro = cut.stripHTML(micro)
 
         Dim spno_data As New class_spno
         spno_data.find_spno_detail(sp_code)
