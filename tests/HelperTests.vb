@@ -1,4 +1,4 @@
-''' <summary>The helper calls that the jobs rest on, grouped by purpose.</summary>
+''' <summary>The helper calls that the program rests on, grouped by purpose.</summary>
 Public Class DateHelperTests
     <Fact>
     Public Sub Buddhist_era_dates_become_Gregorian_text_and_Thai_month_names()

@@ -6,7 +6,7 @@ Imports System.Threading
 ''' <summary>
 ''' What the tests share: the C: folders that the code names (below the working folder, under
 ''' MONO_IOMAP=all), the stand-in web service serving the data below, mainpage loaded as the
-''' program loads it, and the closing of the windows that a job opens, so that no test waits on one.
+''' program loads it, and the closing of the windows that a handler opens, so that no test waits on one.
 ''' </summary>
 Module Lab
     Public ReadOnly Data As XElement =

@@ -1,6 +1,6 @@
 Imports System.Drawing
 
-''' <summary>The list, search and STAT jobs of mainpage, run through its own handlers.</summary>
+''' <summary>The lists, searches and STAT search of mainpage, run through its own handlers.</summary>
 Public Class ListTests
     Private Shared Function Rows(ByVal list As ListView) As String()
         Return list.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToArray()
