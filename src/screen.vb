@@ -7,7 +7,7 @@ Public Class screen
     ''' <summary>
     ''' A click anywhere on the form closes the splash screen.
     ''' </summary>
-    Private Sub screen_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyClass.MouseClick
+    Private Sub screen_MouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseClick
         Me.Close()
     End Sub
 End Class
